@@ -1,7 +1,7 @@
 Public Class Form1
     Dim pnlText As New Panel With {.Top = 25, .Left = 10, .Parent = Me, .Height = 50, .Width = 190}
     Dim pnlBtn As New Panel With {.Top = 70, .Left = 10, .Parent = Me, .Height = 250, .Width = Width}
-    Dim lblEnterNum As New Label With {.Parent = pnlText, .Width = pnlText.Width - 10, .BackColor = Color.Transparent, .Height = 25, .Top = 20, .Left = 7, .TextAlign = ContentAlignment.MiddleRight, .ForeColor = ColorTranslator.FromHtml("#333333")}
+    Dim lblEnterNum As New Label With {.Parent = pnlText, .Width = pnlText.Width - 10, .BackColor = Color.Transparent, .Height = 30, .Top = 20, .Left = 7, .TextAlign = ContentAlignment.MiddleRight, .ForeColor = ColorTranslator.FromHtml("#333333")}
     Dim lblShowNum As New Label With {.Parent = pnlText, .Width = pnlText.Width - 10, .Left = 7, .BackColor = Color.Transparent, .TextAlign = ContentAlignment.MiddleRight, .ForeColor = ColorTranslator.FromHtml("#333333")}
     ''' <summary>
     ''' Slots hold the skins loaded from 0.jpg to 10.jpg: 0/1/2 normal key, "=" and "0"; 3/4/5
@@ -117,7 +117,7 @@ Public Class Form1
         Dim fntBtn1 As New Font("Segoe UI", 10)
         Dim fntBtn2 As New Font("Segoe UI", 13, FontStyle.Bold)
         Dim fntTextbox As New Font("Consolas", 17)
-        Dim icoFormIcon As New Icon(Environment.CurrentDirectory & "\cal\icon.ico")
+        Dim icoFormIcon As New Icon(IO.Path.Combine(Environment.CurrentDirectory, "cal", "icon.ico"))
         ' strText, locY and locX are parallel arrays of 28 entries indexed by button.
         Dim strText() As String = New String(27) {"MC", "MR", "MS", "M+", "M-", "←", "CE", "C", "±", "√", "7", "8", "9", "/", "%", "4", "5", "6", "*", "1/×", "1", "2", "3", "-", "=", "0", ".", "+"}
         Dim locY As Integer() = New Integer(27) {15, 15, 15, 15, 15, 47, 47, 47, 47, 47, 79, 79, 79, 79, 79, 111, 111, 111, 111, 111, 143, 143, 143, 143, 143, 175, 175, 175}
@@ -126,7 +126,7 @@ Public Class Form1
 
         Dim i As Integer = 0
         Do
-            imgBtn(i) = Image.FromFile(Environment.CurrentDirectory & "\cal\" & Convert.ToString(i) & ".jpg")
+            imgBtn(i) = Image.FromFile(IO.Path.Combine(Environment.CurrentDirectory, "cal", Convert.ToString(i) & ".jpg"))
             i += 1
         Loop Until i > 10
         Me.Icon = icoFormIcon
@@ -166,7 +166,7 @@ Public Class Form1
             AddHandler btnNum(i).Click, AddressOf btn_Click
         Next
     End Sub
-    Private Sub btn_MouseEnter(sender As Object, e As System.EventArgs) Handles Me.MouseEnter
+    Private Sub btn_MouseEnter(sender As Object, e As System.EventArgs)
         ' The sender is read late-bound as the button Label.
         sender.Image = imgBtn(3)
         If sender.text = "0" Then
@@ -176,7 +176,7 @@ Public Class Form1
             sender.image = imgBtn(4)
         End If
     End Sub
-    Private Sub btn_MouseLeave(sender As Object, e As System.EventArgs) Handles Me.MouseLeave
+    Private Sub btn_MouseLeave(sender As Object, e As System.EventArgs)
         sender.Image = imgBtn(0)
         If sender.text = "0" Then
             sender.image = imgBtn(2)
@@ -185,7 +185,7 @@ Public Class Form1
             sender.image = imgBtn(1)
         End If
     End Sub
-    Private Sub btn_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub btn_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs)
         sender.Image = imgBtn(7)
         If sender.text = "0" Then
             sender.image = imgBtn(9)
@@ -194,7 +194,7 @@ Public Class Form1
             sender.image = imgBtn(8)
         End If
     End Sub
-    Private Sub btn_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+    Private Sub btn_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs)
         sender.Image = imgBtn(0)
         If sender.text = "0" Then
             sender.image = imgBtn(2)
@@ -203,7 +203,7 @@ Public Class Form1
             sender.image = imgBtn(1)
         End If
     End Sub
-    Private Sub btn_Click(sender As Object, e As System.EventArgs) Handles Me.Click
+    Private Sub btn_Click(sender As Object, e As System.EventArgs)
         ' The key's caption is the input token passed to EnterNum.
         Call EnterNum(sender.text)
     End Sub
