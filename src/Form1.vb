@@ -13,23 +13,24 @@ Public Class Form1
         InitializeComponent()
     End Sub
     Sub EnterNum(ByVal num As String)
-        ' Static, so both flags persist between calls; the point flag is cleared only when an
-        ' operator is entered, allowing one "." per number.
-        Static isJustEnterPoint As Boolean = False
+        ' Static, so the flag persists between calls.
         Static justJustEnterSymbol As Boolean = False
 
         ' A lone "0" is replaced by the first digit, but kept before "." so the entry reads "0.".
         If lblEnterNum.Text = "0" And num <> "." Then
             lblEnterNum.Text = ""
         End If
+        ' "sqrt(x)" in the history only records the step: "=" and the operators go on from the
+        ' root in the entry, as after "=".
+        If lblShowNum.Text.StartsWith("sqrt(") And num Like "[-+*/=]" Then
+            lblShowNum.Text = ""
+        End If
         Select Case num
             Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9", "."
-                If num = "." And isJustEnterPoint = True Then
+                ' One "." per number: refused while the entry already holds one.
+                If num = "." And lblEnterNum.Text.Contains(".") Then
                     Exit Sub
                 Else
-                    If num = "." Then
-                        isJustEnterPoint = True
-                    End If
                     lblEnterNum.Text = lblEnterNum.Text & num
                     justJustEnterSymbol = False
                 End If
@@ -44,7 +45,6 @@ Public Class Form1
                     ' Resetting to "0" lets the next digit overwrite it through the leading-zero
                     ' rule above.
                     lblEnterNum.Text = "0"
-                    isJustEnterPoint = False
                 End If
             Case "√"
                 If Not lblEnterNum.Text = "" Then

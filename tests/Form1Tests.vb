@@ -116,4 +116,18 @@ Public Class Form1Tests
         Next
         Assert.Equal(9, seen.Distinct().Count())
     End Sub
+
+    <Fact>
+    Public Sub RootGoesOnAsTheEntry()
+        Assert.Equal("3", Click("9 √"))
+        Assert.Equal("sqrt(9)", History)
+        Assert.Equal("3", Click("="))
+        Assert.Equal("5", Click("C 1 6 √ + 1 ="))
+    End Sub
+
+    <Fact>
+    Public Sub PointIsRefusedOnlyWhileTheEntryHoldsOne()
+        Assert.Equal("2", Click("1 . 5 + 2 . 2 5 = C 0 . 5 * 4 ="))
+        Assert.Equal("4.5", Click("C 1 . 5 + 2 = . + 1 ="))
+    End Sub
 End Class
