@@ -13,8 +13,9 @@ Public Class Form1
         InitializeComponent()
     End Sub
     Sub EnterNum(ByVal num As String)
-        ' Static, so the flag persists between calls.
+        ' Static, so the flag and the memory persist between calls.
         Static justJustEnterSymbol As Boolean = False
+        Static memory As Double = 0
 
         ' A lone "0" is replaced by the first digit, but kept before "." so the entry reads "0.".
         If lblEnterNum.Text = "0" And num <> "." Then
@@ -69,6 +70,27 @@ Public Class Form1
                     lblShowNum.Text = lblShowNum.Text & " " & lblEnterNum.Text
                 End If
                 calculat(Trim(lblShowNum.Text))
+            ' Val reads the entry left blank from a lone "0" (see above) as 0.
+            Case "CE"
+                lblEnterNum.Text = "0"
+            Case "±"
+                lblEnterNum.Text = -Val(lblEnterNum.Text)
+            Case "%"
+                lblEnterNum.Text = Val(lblEnterNum.Text) / 100
+            Case "1/×"
+                lblEnterNum.Text = 1 / Val(lblEnterNum.Text)
+            Case "MS"
+                memory = Val(lblEnterNum.Text)
+            Case "M+"
+                memory += Val(lblEnterNum.Text)
+            Case "M-"
+                memory -= Val(lblEnterNum.Text)
+            Case "MC"
+                memory = 0
+            Case "MR"
+                ' The recalled number stands as a typed one: the next operator goes on from it.
+                lblEnterNum.Text = memory
+                justJustEnterSymbol = False
         End Select
     End Sub
     Sub calculat(ByVal num As String)

@@ -130,4 +130,22 @@ Public Class Form1Tests
         Assert.Equal("2", Click("1 . 5 + 2 . 2 5 = C 0 . 5 * 4 ="))
         Assert.Equal("4.5", Click("C 1 . 5 + 2 = . + 1 ="))
     End Sub
+
+    <Fact>
+    Public Sub MemoryKeys()
+        Assert.Equal("7", Click("5 MS C 2 + MR ="))
+        Assert.Equal("21", Click("C 2 + MR * 3 ="))
+        Assert.Equal("6", Click("C 5 MS C 3 M+ C 2 M- C MR"))
+        Assert.Equal("0", Click("C 5 MS MC C 9 MR"))
+    End Sub
+
+    <Fact>
+    Public Sub EntryKeys()
+        Assert.Equal("0", Click("2 + 5 CE"))
+        Assert.Equal(" 2 +", History)
+        Assert.Equal("5", Click("3 ="))
+        Assert.Equal("6", Click("C 4 ± + 1 0 ="))
+        Assert.Equal("0.5", Click("C 5 0 %"))
+        Assert.Equal("0.25", Click("C 4 1/×"))
+    End Sub
 End Class
