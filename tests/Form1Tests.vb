@@ -29,6 +29,10 @@ Public Class Form1Tests
         Return CType(Field("pnlBtn"), Panel).Controls.OfType(Of Label)()
     End Function
 
+    Private Function Key(caption As String) As Label
+        Return Keys().Single(Function(k) k.Text = caption)
+    End Function
+
     Private Shared Sub Raise(target As Control, handler As String, e As EventArgs)
         GetType(Control).GetMethod(handler, Hidden).Invoke(target, {e})
     End Sub
@@ -36,7 +40,7 @@ Public Class Form1Tests
     ''' <summary>Clicks the keys with these captions, split by spaces, and returns the entry.</summary>
     Private Function Click(captions As String) As String
         For Each caption In captions.Split(" "c)
-            Raise(Keys().Single(Function(k) k.Text = caption), "OnClick", EventArgs.Empty)
+            Raise(Key(caption), "OnClick", EventArgs.Empty)
         Next
         Return Entry
     End Function
@@ -57,7 +61,7 @@ Public Class Form1Tests
     Public Sub StartShowsKeypadAndZero()
         Assert.Equal("Calculator", form.Text)
         Assert.Equal(28, Keys().Select(Function(k) k.Location).Distinct().Count())
-        Assert.Equal(New Size(34, 59), Keys().Single(Function(k) k.Text = "=").Size)
+        Assert.Equal(New Size(34, 59), Key("=").Size)
         Assert.Equal("0", Entry)
         ' Mono's Label draws no line taller than itself: the entry must hold its font's line.
         Dim entryLabel As Label = Field("lblEnterNum")
@@ -102,11 +106,11 @@ Public Class Form1Tests
         Raise(form, "OnMouseEnter", EventArgs.Empty)
         Dim seen As New List(Of Image)
         For Each caption In {"7", "=", "0"}
-            Dim key = Keys().Single(Function(k) k.Text = caption)
-            Dim skins As New List(Of Image) From {key.Image}
+            Dim keyLabel = Key(caption)
+            Dim skins As New List(Of Image) From {keyLabel.Image}
             For Each handler In {"OnMouseEnter", "OnMouseDown", "OnMouseUp", "OnMouseLeave"}
-                Raise(key, handler, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
-                skins.Add(key.Image)
+                Raise(keyLabel, handler, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+                skins.Add(keyLabel.Image)
             Next
             ' normal, hover, pressed; back to normal on release and on leaving
             Assert.Equal(3, skins.Distinct().Count())
