@@ -18,13 +18,13 @@ Public Class Form1
         Static memory As Double = 0
 
         ' A lone "0" is replaced by the first digit, but kept before "." so the entry reads "0.".
-        If lblEnterNum.Text = "0" And num <> "." Then
+        If lblEnterNum.Text = "0" And num Like "#" Then
             lblEnterNum.Text = ""
         End If
-        ' "sqrt(x)" in the history only records the step: "=" and the operators go on from the
-        ' root in the entry, as after "=".
-        If lblShowNum.Text.StartsWith("sqrt(") And num Like "[-+*/=]" Then
-            lblShowNum.Text = ""
+        ' " sqrt(x)" ends the history only to record the step: "=", the operators and the next √
+        ' drop it and go on from the root in the entry, after any pending " number op".
+        If lblShowNum.Text.Contains(" sqrt(") And num Like "[-+*/=√]" Then
+            lblShowNum.Text = RTrim(Split(lblShowNum.Text, " sqrt(")(0))
         End If
         Select Case num
             Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9", "."
@@ -49,7 +49,7 @@ Public Class Form1
                 End If
             Case "√"
                 If Not lblEnterNum.Text = "" Then
-                    lblShowNum.Text = "sqrt(" & lblEnterNum.Text & ")"
+                    lblShowNum.Text = lblShowNum.Text & " sqrt(" & lblEnterNum.Text & ")"
                     ' The string is converted to Double implicitly for Math.Sqrt.
                     lblEnterNum.Text = Math.Sqrt(lblEnterNum.Text)
                 End If
@@ -57,8 +57,8 @@ Public Class Form1
                 If Not lblEnterNum.Text = "" Then
                     lblEnterNum.Text = Mid(lblEnterNum.Text, 1, lblEnterNum.Text.Length - 1)
                 End If
-                ' Removing the last character leaves the entry at "0" rather than blank.
-                If lblEnterNum.Text = "" Then
+                ' Removing the last character leaves the entry at "0" rather than blank or a lone "-".
+                If lblEnterNum.Text = "" Or lblEnterNum.Text = "-" Then
                     lblEnterNum.Text = "0"
                 End If
             Case "C"
@@ -70,7 +70,6 @@ Public Class Form1
                     lblShowNum.Text = lblShowNum.Text & " " & lblEnterNum.Text
                 End If
                 calculat(Trim(lblShowNum.Text))
-            ' Val reads the entry left blank from a lone "0" (see above) as 0.
             Case "CE"
                 lblEnterNum.Text = "0"
             Case "±"

@@ -82,12 +82,16 @@ Public Class Form1Tests
         Assert.Equal("", History)
         Assert.Equal("-14", Click("C 9 - 2 3 ="))
         Assert.Equal("5", Click("C 2 + + 3 ="))
+        ' A lone "0" is an operand like any other, for "=" and for the next operator.
+        Assert.Equal("0", Click("C 2 * 0 ="))
+        Assert.Equal("-5", Click("C 2 - 2 = - 5 ="))
     End Sub
 
     <Fact>
     Public Sub BackspaceAndClear()
         Assert.Equal("1", Click("1 2 ←"))
         Assert.Equal("0", Click("←"))
+        Assert.Equal("0", Click("C 2 - 5 = ←"))
         Assert.Equal("0", Click("5 + 3 C"))
         Assert.Equal("", History)
     End Sub
@@ -124,8 +128,11 @@ Public Class Form1Tests
     <Fact>
     Public Sub RootGoesOnAsTheEntry()
         Assert.Equal("3", Click("9 √"))
-        Assert.Equal("sqrt(9)", History)
+        Assert.Equal(" sqrt(9)", History)
         Assert.Equal("3", Click("="))
+        Assert.Equal("2", Click("C 2 + 1 6 √ √"))
+        Assert.Equal(" 2 + sqrt(4)", History)
+        Assert.Equal("4", Click("="))
         Assert.Equal("5", Click("C 1 6 √ + 1 ="))
     End Sub
 
