@@ -14,7 +14,7 @@ Public Class Form1
     End Sub
     Sub EnterNum(ByVal num As String)
         ' Static, so the flag and the memory persist between calls.
-        Static justJustEnterSymbol As Boolean = False
+        Static isJustEnterSymbol As Boolean = False
         Static memory As Double = 0
 
         ' A lone "0" is replaced by the first digit, but kept before "." so the entry reads "0.".
@@ -33,13 +33,13 @@ Public Class Form1
                     Exit Sub
                 Else
                     lblEnterNum.Text = lblEnterNum.Text & num
-                    justJustEnterSymbol = False
+                    isJustEnterSymbol = False
                 End If
             Case "+", "-", "*", "/"
-                If justJustEnterSymbol = True Or lblEnterNum.Text = "" Then
+                If isJustEnterSymbol = True Or lblEnterNum.Text = "" Then
                     Exit Sub
                 Else
-                    justJustEnterSymbol = True
+                    isJustEnterSymbol = True
                     ' Each operator appends " number op", so the history starts with a space and
                     ' is trimmed before evaluation.
                     lblShowNum.Text = lblShowNum.Text & " " & lblEnterNum.Text & " " & num
@@ -89,7 +89,7 @@ Public Class Form1
             Case "MR"
                 ' The recalled number stands as a typed one: the next operator goes on from it.
                 lblEnterNum.Text = memory
-                justJustEnterSymbol = False
+                isJustEnterSymbol = False
         End Select
     End Sub
     Sub calculat(ByVal num As String)
