@@ -69,7 +69,7 @@ Public Class Form1
                 If Not lblEnterNum.Text = "" Then
                     lblShowNum.Text = lblShowNum.Text & " " & lblEnterNum.Text
                 End If
-                calculat(Trim(lblShowNum.Text))
+                Calculate(Trim(lblShowNum.Text))
             Case "CE"
                 lblEnterNum.Text = "0"
             Case "±"
@@ -92,7 +92,7 @@ Public Class Form1
                 isJustEnterSymbol = False
         End Select
     End Sub
-    Sub calculat(ByVal num As String)
+    Sub Calculate(ByVal expression As String)
         Dim Result As Double
         Dim Before_Number As Double
         Dim [Operator] As String
@@ -100,7 +100,7 @@ Public Class Form1
         Dim ArrNum() As String
         Dim i As Integer
         ' Tokens alternate number, operator, number, for example "2 + 3 * 4".
-        ArrNum = Split(num, " ")
+        ArrNum = Split(expression, " ")
         ' With a single number the loop never runs and that number is the result; if it fails to
         ' parse, the result is 0.
         Double.TryParse(ArrNum(0), Result)
