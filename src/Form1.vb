@@ -5,7 +5,7 @@ Public Class Form1
     Dim lblShowNum As New Label With {.Parent = pnlText, .Width = pnlText.Width - 10, .Left = 7, .BackColor = Color.Transparent, .TextAlign = ContentAlignment.MiddleRight, .ForeColor = ColorTranslator.FromHtml("#333333")}
     ''' <summary>
     ''' Slots hold the skins loaded from 0.jpg to 10.jpg: 0/1/2 normal key, "=" and "0"; 3/4/5
-    ''' hover; 7/8/9 pressed; 6 entry panel; 10 history panel.
+    ''' hover; 7/8/9 pressed; 6 entry panel; 10 form background.
     ''' </summary>
     Dim imgBtn(10) As Image
     Sub New()
@@ -128,8 +128,8 @@ Public Class Form1
         lblEnterNum.Text = Result
     End Sub
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
-        Dim pnlHistory As New Panel
-        With pnlHistory
+        Dim pnlBackground As New Panel
+        With pnlBackground
             .Parent = Me
             .Height = Height
             .Width = Width
@@ -154,7 +154,7 @@ Public Class Form1
         lblEnterNum.Font = fntTextbox
         lblEnterNum.Text = 0
         pnlText.BackgroundImage = imgBtn(6)
-        pnlHistory.BackgroundImage = imgBtn(10)
+        pnlBackground.BackgroundImage = imgBtn(10)
         For i = 0 To 27
             btnNum(i) = New Label
             With btnNum(i)
