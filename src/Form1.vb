@@ -147,7 +147,7 @@ Public Class Form1
 
         Dim i As Integer = 0
         Do
-            imgBtn(i) = Image.FromFile(IO.Path.Combine(Environment.CurrentDirectory, "cal", Convert.ToString(i) & ".jpg"))
+            imgBtn(i) = Image.FromFile(IO.Path.Combine(Environment.CurrentDirectory, "cal", i & ".jpg"))
             i += 1
         Loop Until i > 10
         Me.Icon = icoFormIcon
